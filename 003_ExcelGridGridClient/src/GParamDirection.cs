@@ -1,0 +1,7 @@
+namespace ExcelGrid.GridClient
+{
+	/// <summary>
+	/// Represents input/output parameter
+	/// </summary>
+	public enum GParamDirection{Input, Output}
+}

@@ -1,0 +1,7 @@
+namespace ExcelGrid.GridClient
+{
+	/// <summary>
+	/// File or a Value
+	/// </summary>
+	public enum GParamType{File, ValueParameter}
+}
