@@ -434,11 +434,11 @@ Public Class frmGClient
                     For n = inputs.GetLowerBound(1) To inputs.GetUpperBound(1)
                         Dim ip1 As GParameter = New GParameter
                         ip1.ParamName = "P" & n
-                        ip1.ParameterDirection = GParamDirection.In
+                        ip1.ParameterDirection = GParamDirection.Input
                         If radFile.Checked Then
-                            ip1.ParameterType = GParamType.FileGeneric
+                            ip1.ParameterType = GParamType.File
                         Else
-                            ip1.ParameterType = GParamType.Text
+                            ip1.ParameterType = GParamType.ValueParameter
                         End If
                         ip1.Value = CStr(inputs(i, n))
                         j0.Add(ip1)
@@ -447,11 +447,11 @@ Public Class frmGClient
                     For n = inputs.GetLowerBound(0) To inputs.GetUpperBound(0)
                         Dim ip2 As GParameter = New GParameter
                         ip2.ParamName = "P" & n
-                        ip2.ParameterDirection = GParamDirection.In
+                        ip2.ParameterDirection = GParamDirection.Input
                         If radFile.Checked Then
-                            ip2.ParameterType = GParamType.FileGeneric
+                            ip2.ParameterType = GParamType.File
                         Else
-                            ip2.ParameterType = GParamType.Text
+                            ip2.ParameterType = GParamType.ValueParameter
                         End If
                         ip2.Value = CStr(inputs(n, i))
                         j0.Add(ip2)
@@ -462,8 +462,8 @@ Public Class frmGClient
                 If radAlchemi.Checked Then
                     For Each li As ListViewItem In lvOP.Items
                         Dim par2 As GParameter = New GParameter
-                        par2.ParameterDirection = GParamDirection.Out
-                        par2.ParameterType = GParamType.FileGeneric
+                        par2.ParameterDirection = GParamDirection.Output
+                        par2.ParameterType = GParamType.File
                         par2.Value = li.Text.ToString
                         j0.Add(par2)
                     Next
@@ -564,7 +564,7 @@ Public Class frmGClient
         Select Case status
             Case Job.JobStatusType.Executing
                 mSt = " is executing..."
-            Case Job.JobStatusType.Waiting_Submission
+            Case Job.JobStatusType.Ready
                 mSt = " is waiting for submission..."
         End Select
         If mSt <> "" Then
