@@ -100,7 +100,7 @@ Imports Office = Microsoft.Office.Core
             Dim thisAssembly As [Assembly]
             thisAssembly = System.Reflection.Assembly.GetExecutingAssembly()
             ' The runner must sit in the same folder as this add-in's assembly.
-            location = Directory.GetParent(thisAssembly.Location).FullName + "\ExcelGrid.ExcelGridRunner.exe"
+            location = Path.Combine(Directory.GetParent(thisAssembly.Location).FullName, "ExcelGrid.ExcelGridRunner.exe")
             Dim proc As Process
             proc = New Process()
 
