@@ -187,7 +187,8 @@ Public Class frmGClient
     End Sub
 
     Private Sub cmdRemOPF_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdRemOPF.Click
-        For Each li As ListViewItem In lvOP.Items
+        ' A copy is walked, since under Mono the items' own enumerator skips one after a removal.
+        For Each li As ListViewItem In New ArrayList(lvOP.Items)
             If li.Selected Then
                 lvOP.Items.Remove(li)
             End If
@@ -384,6 +385,11 @@ Public Class frmGClient
             frmProg.Close()
         End If
         frmProg = Nothing
+        ' Application.Exit raises Closing, which comes back here; under Mono a nested Exit would
+        ' recurse without end, so only the first call exits, as .NET does.
+        Static exiting As Boolean
+        If exiting Then Exit Sub
+        exiting = True
         System.Windows.Forms.Application.Exit()
     End Sub
 

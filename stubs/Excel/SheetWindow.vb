@@ -23,7 +23,8 @@ Namespace Microsoft.Office.Interop.Excel
             Controls.Add(menu)
             MainMenuStrip = menu
             AddHandler tools.DropDownOpening, AddressOf ShowTools
-            AddHandler grid.SelectionChanged, AddressOf SelectCells
+            AddHandler grid.MouseUp, AddressOf SelectCells
+            AddHandler grid.KeyUp, AddressOf SelectCells
             AddHandler sheet.Changed, AddressOf SheetChanged
             ShowCells()
             ShowTools(Nothing, Nothing)
@@ -58,7 +59,10 @@ Namespace Microsoft.Office.Interop.Excel
             If IsHandleCreated Then BeginInvoke(New MethodInvoker(AddressOf ShowCells))
         End Sub
 
-        ''' <summary>Raises SelectionChange with the rectangle that holds the selected cells.</summary>
+        ''' <summary>
+        ''' Raises SelectionChange with the rectangle that holds the selected cells, once the user has
+        ''' selected them with the mouse or the keys.
+        ''' </summary>
         Private Sub SelectCells(ByVal sender As Object, ByVal e As EventArgs)
             If grid.SelectedCells.Count = 0 Then Exit Sub
             Dim top As Integer = Integer.MaxValue, left As Integer = Integer.MaxValue, bottom As Integer = 0, right As Integer = 0

@@ -3,11 +3,13 @@ Imports System.Threading
 
 ''' <summary>
 ''' Drives forms as a person would: each form runs on a thread of its own with its message loop, as
-''' a program's Main runs it, and each message box that shows meanwhile is answered and its text kept.
+''' a program's Main runs it; each message box that shows meanwhile is answered and its text kept,
+''' and a file dialog is given FileToOpen.
 ''' </summary>
 Friend Class Ui
     Friend ReadOnly Messages As New List(Of String)
     Friend Answer As DialogResult = DialogResult.OK
+    Friend FileToOpen As String
 
     ''' <summary>Runs make's form on a new UI thread and waits until it has shown.</summary>
     Friend Function Start(Of T As Form)(ByVal make As Func(Of T)) As T
@@ -31,22 +33,43 @@ Friend Class Ui
         WaitFor(Function() done.IsCompleted)
     End Sub
 
-    ''' <summary>Clicks the named button of the form.</summary>
     Friend Sub Click(ByVal form As Form, ByVal name As String)
-        [Do](form, Sub() CType(form.Controls.Find(name, True)(0), Button).PerformClick())
+        [Do](form, Sub() Find(Of Button)(form, name).PerformClick())
     End Sub
 
-    ''' <summary>Waits up to a minute for condition, answering message boxes meanwhile.</summary>
+    ''' <summary>The first control of type T in the form that fits.</summary>
+    Friend Shared Function Find(Of T As Control)(ByVal form As Control, ByVal fits As Func(Of T, Boolean)) As T
+        For Each c As Control In form.Controls
+            If TypeOf c Is T AndAlso fits(CType(c, T)) Then Return CType(c, T)
+            Dim inner As T = Find(c, fits)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    Friend Shared Function Find(Of T As Control)(ByVal form As Control, ByVal name As String) As T
+        Return Find(Of T)(form, Function(c) c.Name = name)
+    End Function
+
+    ''' <summary>Waits up to a minute for condition, answering message boxes and file dialogs meanwhile.</summary>
     Friend Sub WaitFor(ByVal condition As Func(Of Boolean))
         Dim timeout As Date = Now.AddSeconds(60)
         While Not condition()
             Assert.True(Now < timeout, "timed out; messages: " & String.Join(" | ", Messages))
             For Each box As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                If box.GetType().Name = "MessageBoxForm" AndAlso box.Visible Then
+                If Not box.Visible Then Continue For
+                If box.GetType().Name = "MessageBoxForm" Then
                     Messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
                     box.BeginInvoke(Sub() box.DialogResult = Answer)
-                    Thread.Sleep(200)
+                ElseIf box.GetType().Name = "DialogForm" Then
+                    box.BeginInvoke(Sub()
+                                        Find(Of ComboBox)(box, Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FileToOpen
+                                        Find(Of Button)(box, Function(b) b.Text = "Open").PerformClick()
+                                    End Sub)
+                Else
+                    Continue For
                 End If
+                Thread.Sleep(300)
             Next
             Thread.Sleep(50)
         End While
