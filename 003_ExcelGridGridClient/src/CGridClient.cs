@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Threading;
 
 namespace ExcelGrid.GridClient
 {
@@ -33,39 +34,48 @@ namespace ExcelGrid.GridClient
 		protected CGridClient()
 		{	
 		}
+		/// <summary>
+		/// The events are raised on the thread that made the client, through its context: the run's
+		/// own threads report, and a form's handlers may only touch its controls on the form's thread.
+		/// </summary>
+		private SynchronizationContext context = SynchronizationContext.Current;
+		private void Raise(ThreadStart raise)
+		{
+			if (context == null) raise(); else context.Send(delegate { raise(); }, null);
+		}
 		protected void OnJobComplete(string id, object[] result)
 		{
 			if (JobComplete!=null)
 			{
-				JobComplete(id,result);
+				Raise(delegate { JobComplete(id,result); });
 			}
 		}
 		protected void OnJobFailed(string id, Exception e)
 		{
 			if (JobFailed!=null)
 			{
-				JobFailed(id,e);
+				Raise(delegate { JobFailed(id,e); });
 			}
 		}
 		protected void OnAppStatus(string status, AppStatusType msgType)
 		{
 			if (AppStatus!=null)
 			{
-				AppStatus(status, msgType);
+				Raise(delegate { AppStatus(status, msgType); });
 			}
 		}
 		protected void OnJobStatus(Job.JobStatusType status, string id)
 		{
 			if (JobStatus!=null)
 			{
-				JobStatus(status, id);
+				Raise(delegate { JobStatus(status, id); });
 			}
 		}
 		protected void OnJobError(Exception e)
 		{
 			if (JobError!=null)
 			{
-				JobError(e);
+				Raise(delegate { JobError(e); });
 			}
 		}
 		protected void OnAppComplete()
@@ -76,7 +86,7 @@ namespace ExcelGrid.GridClient
 			if (AppComplete!=null && !appComplete)
 			{
 				// Reports the number of done jobs and the number of failed jobs.
-				AppComplete(doneJobs.Count, failedJobs.Count);
+				Raise(delegate { AppComplete(doneJobs.Count, failedJobs.Count); });
 				appComplete = true;
 			}
 		}

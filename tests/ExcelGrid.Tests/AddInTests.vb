@@ -1,4 +1,3 @@
-Imports System.Threading
 Imports Extensibility
 Imports Microsoft.Office.Core
 Imports Microsoft.Office.Interop
@@ -48,9 +47,7 @@ Public Class AddInTests
         Dim app As New Excel.Application(Nothing)
         Loaded(app)
         Dim ui As New Ui()
-        Dim th As New Thread(Sub() Buttons(app)(0).Execute())
-        th.Start()
-        ui.WaitFor(Function() Not th.IsAlive)
+        ui.Do(Sub() Buttons(app)(0).Execute())
         Assert.Contains("NullReferenceException", ui.Messages.Single())
     End Sub
 

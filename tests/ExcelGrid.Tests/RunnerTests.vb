@@ -18,7 +18,7 @@ Public Class RunnerTests
         runner = ui.Start(Function() New frmGClient())
         Assert.StartsWith("Error Getting Application Settings", ui.Messages.Single())
         ui.Messages.Clear()
-        ui.Do(runner, Sub() app.SheetForm.Show())
+        ui.Do(Sub() app.SheetForm.Show())
         sheet = Ui.Find(Of DataGridView)(app.SheetForm, Function(g) True)
     End Sub
 
@@ -27,11 +27,11 @@ Public Class RunnerTests
     End Function
 
     Private Sub SetText(ByVal name As String, ByVal value As String)
-        ui.Do(runner, Sub() Ui.Find(Of Control)(runner, name).Text = value)
+        ui.Do(Sub() Ui.Find(Of Control)(runner, name).Text = value)
     End Sub
 
     Private Sub SelectCells(ByVal ParamArray cells As Drawing.Point())
-        ui.Do(runner, Sub()
+        ui.Do(Sub()
                           sheet.ClearSelection()
                           For Each cell As Drawing.Point In cells
                               sheet(cell.X, cell.Y).Selected = True
@@ -64,10 +64,8 @@ Public Class RunnerTests
     <Fact> Public Sub WithoutASheetTheRunnerSaysSoAndQuits()
         IO.File.Delete(settings)
         app = New Excel.Application(Nothing)
-        runner = New frmGClient()
-        Dim th As New Threading.Thread(Sub() Application.Run(runner))
-        th.Start()
-        ui.WaitFor(Function() Not th.IsAlive)
+        runner = ui.Start(Function() New frmGClient())
+        ui.WaitFor(Function() runner.IsDisposed)
         Assert.Contains(ui.Messages, Function(m) m.StartsWith("Connected to Excel : Couldnt get excel sheet!"))
     End Sub
 
@@ -83,7 +81,7 @@ Public Class RunnerTests
         Assert.Equal(2, Items("lv").Count)
         Assert.NotEqual("SumJob", Items("lv")(1).Text)
         Assert.StartsWith("SumJob", Items("lv")(1).Text)
-        ui.Do(runner, Sub()
+        ui.Do(Sub()
                           Dim lv As ListView = Ui.Find(Of ListView)(runner, "lv")
                           GetType(ListView).GetMethod("OnAfterLabelEdit", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(lv, {New LabelEditEventArgs(first.Index, "sum")})
                           first.Selected = True
@@ -101,9 +99,9 @@ Public Class RunnerTests
         Start("")
         For Each name As String In {"a.txt", "b.txt", "c.txt"}
             ui.Click(runner, "cmdAddOPF")
-            ui.Do(runner, Sub() Items("lvOP").Cast(Of ListViewItem).Single(Function(i) i.Text = "").Text = name)
+            ui.Do(Sub() Items("lvOP").Cast(Of ListViewItem).Single(Function(i) i.Text = "").Text = name)
         Next
-        ui.Do(runner, Sub()
+        ui.Do(Sub()
                           For Each item As ListViewItem In Items("lvOP")
                               item.Selected = item.Text <> "b.txt"
                           Next
@@ -117,7 +115,7 @@ Public Class RunnerTests
         ui.FileToOpen = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SumJob.exe")
         ui.Click(runner, "cmdAddMapping")
         ui.Click(runner, "cmdAddOPF")
-        ui.Do(runner, Sub()
+        ui.Do(Sub()
                           Items("lvOP")(0).Text = "out.txt"
                           Ui.Find(Of RadioButton)(runner, "radColumn").Checked = True
                           Ui.Find(Of RadioButton)(runner, "radGridbus").Checked = True
@@ -140,9 +138,56 @@ Public Class RunnerTests
         ui.Click(runner, "cmdCancel")
     End Sub
 
+    Private Function Cell(ByVal address As String) As Object
+        Return CType(app.ActiveSheet, Excel.Worksheet).Range(address).Value
+    End Function
+
+    ''' <summary>Runs the three rows of A2:B4 as jobs of the mapped SumJob.exe, into C2:C4; the second fails.</summary>
+    Private Function Run(ByVal gridBus As Boolean) As frmProgress
+        Start("SumJob" & vbLf & "1,2" & vbLf & "3,x" & vbLf & "5,6" & vbLf)
+        ui.FileToOpen = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SumJob.exe")
+        ui.Click(runner, "cmdAddMapping")
+        ui.Click(runner, "cmdAddOPF")
+        ui.Do(Sub()
+                          Items("lvOP")(0).Text = "out.txt"
+                          Ui.Find(Of RadioButton)(runner, "radGridbus").Checked = gridBus
+                      End Sub)
+        SetText("txtInput", "$A$2:$B$4")
+        SetText("txtOutput", "$C$2:$C$4")
+        ui.Click(runner, "cmdRun")
+        Dim progress As frmProgress = Application.OpenForms.OfType(Of frmProgress)().Single()
+        ui.WaitFor(Function() Ui.Find(Of Button)(progress, "cmdCancel").Text = "Close")
+        Assert.Equal({3.0, "ERROR", 11.0}, {CDbl(Cell("C2")), Cell("C3"), CDbl(Cell("C4"))})
+        Assert.Contains("2 jobs completed, 1 jobs failed!", Ui.Find(Of TextBox)(progress, "txtStatus").Text)
+        Assert.Equal(3, Ui.Find(Of ProgressBar)(progress, "pbar").Value)
+        Assert.Empty(ui.Messages)
+        Return progress
+    End Function
+
+    <Fact> Public Sub RunOnAlchemiWritesEachRowsResultIntoItsRowAndCloseQuits()
+        ui.Click(Run(False), "cmdCancel")
+        ui.WaitFor(Function() runner.IsDisposed)
+    End Sub
+
+    <Fact> Public Sub RunWithAMissingExecutableSaysSoAndTheProgressWindowFoldsAndCancels()
+        Start("/no/such/program.exe" & vbLf & "1,2" & vbLf)
+        SetText("txtInput", "$A$2:$B$2")
+        ui.Answer = DialogResult.Yes
+        ui.Click(runner, "cmdRun")
+        Dim progress As frmProgress = Application.OpenForms.OfType(Of frmProgress)().Single()
+        Assert.StartsWith("No executable file mapping found for selected cell : A1!", ui.Messages.Single())
+        ui.WaitFor(Function() Ui.Find(Of TextBox)(progress, "txtStatus").Text.Contains("Input Executable not found!"))
+        ui.Click(progress, "cmdDetails")
+        Assert.Equal({"More >>", "104"}, {Ui.Find(Of Button)(progress, "cmdDetails").Text, CStr(progress.Height)})
+        ui.Click(progress, "cmdDetails")
+        Assert.Equal({"<< Less", "296"}, {Ui.Find(Of Button)(progress, "cmdDetails").Text, CStr(progress.Height)})
+        ui.Click(progress, "cmdCancel")
+        ui.WaitFor(Function() runner.IsDisposed)
+    End Sub
+
     <Fact> Public Sub ClosingTheWorkbookStopsTheRunner()
         Start("")
-        ui.Do(runner, Sub() app.SheetForm.Close())
+        ui.Do(Sub() app.SheetForm.Close())
         ui.WaitFor(Function() runner.IsDisposed)
     End Sub
 End Class

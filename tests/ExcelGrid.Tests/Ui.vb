@@ -2,39 +2,54 @@ Imports System.Reflection
 Imports System.Threading
 
 ''' <summary>
-''' Drives forms as a person would: each form runs on a thread of its own with its message loop, as
-''' a program's Main runs it; each message box that shows meanwhile is answered and its text kept,
-''' and a file dialog is given FileToOpen.
+''' Drives forms as a person would, all on one UI thread with its message loop, as in a program
+''' (Mono's WinForms context sends to the first UI thread made); the loop starts again after a form
+''' calls Application.Exit. Each message box that shows meanwhile is answered and its text kept, and
+''' a file dialog is given FileToOpen.
 ''' </summary>
 Friend Class Ui
+    Private Shared ReadOnly pump As Control = StartPump()
     Friend ReadOnly Messages As New List(Of String)
     Friend Answer As DialogResult = DialogResult.OK
     Friend FileToOpen As String
 
-    ''' <summary>Runs make's form on a new UI thread and waits until it has shown.</summary>
-    Friend Function Start(Of T As Form)(ByVal make As Func(Of T)) As T
-        Dim form As T = Nothing
-        Dim shown As Boolean = False
+    Private Shared Function StartPump() As Control
+        Dim made As Control = Nothing
         Dim th As New Thread(Sub()
-                                 form = make()
-                                 AddHandler form.Shown, Sub() shown = True
-                                 Application.Run(form)
+                                 made = New Control()
+                                 made.CreateControl()
+                                 Do
+                                     Application.Run()
+                                 Loop
                              End Sub)
         th.SetApartmentState(ApartmentState.STA)
         th.IsBackground = True
         th.Start()
-        WaitFor(Function() shown)
+        SpinWait.SpinUntil(Function() made IsNot Nothing AndAlso made.IsHandleCreated)
+        Return made
+    End Function
+
+    ''' <summary>Makes make's form on the UI thread, shows it and waits until it has shown.</summary>
+    Friend Function Start(Of T As Form)(ByVal make As Func(Of T)) As T
+        Dim form As T = Nothing
+        Dim shown As Boolean = False
+        [Do](Sub()
+                 form = make()
+                 AddHandler form.Shown, Sub() shown = True
+                 form.Show()
+             End Sub)
+        WaitFor(Function() shown OrElse form.IsDisposed)
         Return form
     End Function
 
-    ''' <summary>Does action on the form's thread and waits until it is done.</summary>
-    Friend Sub [Do](ByVal form As Control, ByVal action As Action)
-        Dim done As IAsyncResult = form.BeginInvoke(action)
+    ''' <summary>Does action on the UI thread and waits until it is done.</summary>
+    Friend Sub [Do](ByVal action As Action)
+        Dim done As IAsyncResult = pump.BeginInvoke(action)
         WaitFor(Function() done.IsCompleted)
     End Sub
 
     Friend Sub Click(ByVal form As Form, ByVal name As String)
-        [Do](form, Sub() Find(Of Button)(form, name).PerformClick())
+        [Do](Sub() Find(Of Button)(form, name).PerformClick())
     End Sub
 
     ''' <summary>The first control of type T in the form that fits.</summary>
@@ -60,12 +75,12 @@ Friend Class Ui
                 If Not box.Visible Then Continue For
                 If box.GetType().Name = "MessageBoxForm" Then
                     Messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
-                    box.BeginInvoke(Sub() box.DialogResult = Answer)
+                    pump.BeginInvoke(Sub() box.DialogResult = Answer)
                 ElseIf box.GetType().Name = "DialogForm" Then
-                    box.BeginInvoke(Sub()
-                                        Find(Of ComboBox)(box, Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FileToOpen
-                                        Find(Of Button)(box, Function(b) b.Text = "Open").PerformClick()
-                                    End Sub)
+                    pump.BeginInvoke(Sub()
+                                         Find(Of ComboBox)(box, Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = FileToOpen
+                                         Find(Of Button)(box, Function(b) b.Text = "Open").PerformClick()
+                                     End Sub)
                 Else
                     Continue For
                 End If
