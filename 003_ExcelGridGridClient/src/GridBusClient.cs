@@ -210,9 +210,18 @@ namespace ExcelGrid.GridClient
 										}
 										break;
 									default:
+										// Ready or executing: the user is told.
+										this.JobStatusEvent(job);
 										break;
 								}
 							}
+						}
+						// Completion is checked after each poll of the jobs, so that a run whose
+						// last job fails ends too.
+						if (this.jobs.Count == (this.doneJobs.Count+this.failedJobs.Count))
+						{
+							//all done then end execution of app
+							this.OnAppComplete();
 						}
 						//Servers 
 						jobsink = null;
@@ -331,15 +340,8 @@ namespace ExcelGrid.GridClient
 			//now do something with job
 			res = new string[1];
 			res[0] = this.execRemoteCommand("getjoboutput " + j.Name, sw, sr);
-			// The reported id is the name without its first character, for example "j3" gives "3".
-			// An empty name throws here.
-			this.OnJobComplete(j.Name.Substring(1), res);
-			// Completion is checked after each newly done job.
-			if (this.jobs.Count == (this.doneJobs.Count+this.failedJobs.Count))
-			{
-				//all done then end execution of app
-				this.OnAppComplete();
-			}
+			// The reported id is the job's place in Jobs, from 0, as AlchemiClient's thread ids are.
+			this.OnJobComplete(((System.Collections.IList)this.jobs).IndexOf(j).ToString(), res);
 			
 						
 		}
@@ -347,8 +349,8 @@ namespace ExcelGrid.GridClient
 		{
 			try
 			{
-				// Failed jobs are reported by their full name and with a null exception.
-				this.OnJobFailed(j.Name, null);
+				// Failed jobs are reported by the same id, and with a null exception.
+				this.OnJobFailed(((System.Collections.IList)this.jobs).IndexOf(j).ToString(), null);
 				
 			}
 			catch(Exception e)

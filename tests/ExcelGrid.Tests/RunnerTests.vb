@@ -142,22 +142,27 @@ Public Class RunnerTests
         Return CType(app.ActiveSheet, Excel.Worksheet).Range(address).Value
     End Function
 
-    ''' <summary>Runs the three rows of A2:B4 as jobs of the mapped SumJob.exe, into C2:C4; the second fails.</summary>
-    Private Function Run(ByVal gridBus As Boolean) As frmProgress
-        Start("SumJob" & vbLf & "1,2" & vbLf & "3,x" & vbLf & "5,6" & vbLf)
+    ''' <summary>
+    ''' Runs the three rows of A2:B4 as jobs of the mapped SumJob.exe, into C2:C4, on Alchemi, or on
+    ''' the broker at that port; the last fails.
+    ''' </summary>
+    Private Function Run(ByVal brokerPort As Integer) As frmProgress
+        Start("SumJob" & vbLf & "1,2" & vbLf & "5,6" & vbLf & "3,x" & vbLf)
         ui.FileToOpen = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "SumJob.exe")
         ui.Click(runner, "cmdAddMapping")
         ui.Click(runner, "cmdAddOPF")
         ui.Do(Sub()
                           Items("lvOP")(0).Text = "out.txt"
-                          Ui.Find(Of RadioButton)(runner, "radGridbus").Checked = gridBus
+                          Ui.Find(Of RadioButton)(runner, "radGridbus").Checked = brokerPort <> 0
                       End Sub)
+        SetText("txtServer", "localhost")
+        SetText("txtPORT", CStr(brokerPort))
         SetText("txtInput", "$A$2:$B$4")
         SetText("txtOutput", "$C$2:$C$4")
         ui.Click(runner, "cmdRun")
         Dim progress As frmProgress = Application.OpenForms.OfType(Of frmProgress)().Single()
         ui.WaitFor(Function() Ui.Find(Of Button)(progress, "cmdCancel").Text = "Close")
-        Assert.Equal({3.0, "ERROR", 11.0}, {CDbl(Cell("C2")), Cell("C3"), CDbl(Cell("C4"))})
+        Assert.Equal({3.0, 11.0, "ERROR"}, {CDbl(Cell("C2")), CDbl(Cell("C3")), Cell("C4")})
         Assert.Contains("2 jobs completed, 1 jobs failed!", Ui.Find(Of TextBox)(progress, "txtStatus").Text)
         Assert.Equal(3, Ui.Find(Of ProgressBar)(progress, "pbar").Value)
         Assert.Empty(ui.Messages)
@@ -165,8 +170,25 @@ Public Class RunnerTests
     End Function
 
     <Fact> Public Sub RunOnAlchemiWritesEachRowsResultIntoItsRowAndCloseQuits()
-        ui.Click(Run(False), "cmdCancel")
+        ui.Click(Run(0), "cmdCancel")
         ui.WaitFor(Function() runner.IsDisposed)
+    End Sub
+
+    <Fact> Public Sub RunOnGridBusWritesEachRowsResultFromTheBroker()
+        Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        free.Start()
+        Dim port As Integer = CType(free.LocalEndpoint, Net.IPEndPoint).Port
+        free.Stop()
+        Dim here As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim broker As Process = Process.Start(IO.Path.Combine(here, "GridBusBroker.exe"), port & " " & IO.Path.Combine(here, "SumJob.exe"))
+        Try
+            Dim progress As frmProgress = Run(port)
+            Assert.Contains("Waiting for results from monitor...", Ui.Find(Of TextBox)(progress, "txtStatus").Text)
+            ui.Click(progress, "cmdCancel")
+            ui.WaitFor(Function() runner.IsDisposed)
+        Finally
+            broker.Kill()
+        End Try
     End Sub
 
     <Fact> Public Sub RunWithAMissingExecutableSaysSoAndTheProgressWindowFoldsAndCancels()
