@@ -37,7 +37,7 @@ class Broker
 				StreamWriter writer = new StreamWriter(client.GetStream());
 				// The jobs are named as the client names its own: j1, j2...
 				List<BrokerJob> jobs = reader.ReadLine().Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries)
-					.Select((group, i) => new BrokerJob { Name = "j" + (i + 1), Values = group.Split(',').Take(group.Split(',').Length - 1).ToArray() })
+					.Select((group, i) => new BrokerJob { Name = "j" + (i + 1), Values = group.Substring(0, group.Length - 1).Split(',') })
 					.ToList();
 				TcpListener monitor = new TcpListener(IPAddress.Loopback, 0);
 				monitor.Start();

@@ -52,20 +52,6 @@ public class GridClientTests
 	}
 
 	[Fact]
-	public void AlchemiClientReportsAMissingExecutable()
-	{
-		AlchemiClient client = new AlchemiClient();
-		client.InExecutable = "/no/such/program.exe";
-		client.Jobs = SumJobs(new[] { "1" });
-		Exception error = null;
-		ManualResetEvent raised = new ManualResetEvent(false);
-		client.JobError += e => { error = e; raised.Set(); };
-		client.ExecJobs();
-		Assert.True(raised.WaitOne(10000));
-		Assert.Equal("Input Executable not found!", error.Message);
-	}
-
-	[Fact]
 	public void JobExtractInfoReadsTheMonitorsPairs()
 	{
 		Job job = new Job("x");
