@@ -1,5 +1,6 @@
 ' Stand-in for Excel's window on the sheet: a grid where cells can be selected, and a Tools menu
-' that holds the Tools bar's buttons. Closing it closes the workbook.
+' that holds the Tools bar's buttons. Closing it closes the workbook. With no workbook open, it
+' shows no cells.
 Namespace Microsoft.Office.Interop.Excel
     Friend Class SheetWindow
         Inherits Form
@@ -11,7 +12,7 @@ Namespace Microsoft.Office.Interop.Excel
         Friend Sub New(ByVal app As Application)
             Me.app = app
             sheet = CType(app.ActiveSheet, Worksheet)
-            Text = IO.Path.GetFileName(app.ActiveWorkbook.FullName)
+            Text = If(sheet Is Nothing, "Excel", IO.Path.GetFileName(app.ActiveWorkbook.FullName))
             Size = New Drawing.Size(640, 400)
             grid.Dock = DockStyle.Fill
             grid.AllowUserToAddRows = False
@@ -25,8 +26,10 @@ Namespace Microsoft.Office.Interop.Excel
             AddHandler tools.DropDownOpening, AddressOf ShowTools
             AddHandler grid.MouseUp, AddressOf SelectCells
             AddHandler grid.KeyUp, AddressOf SelectCells
-            AddHandler sheet.Changed, AddressOf SheetChanged
-            ShowCells()
+            If sheet IsNot Nothing Then
+                AddHandler sheet.Changed, AddressOf SheetChanged
+                ShowCells()
+            End If
             ShowTools(Nothing, Nothing)
         End Sub
 
