@@ -88,8 +88,10 @@ Public Class frmGClient
     Private Sub frmGClient_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Me.Activate()
-            activateExcel(500)
+            ' Read before attaching to Excel, so that they are there after a retry below too, and a
+            ' quit saves them back as they were.
             getMappings()
+            activateExcel(500)
             Me.Tag = AppMode.NotStarted
         Catch exCom As COMException
             Try
@@ -278,7 +280,7 @@ Public Class frmGClient
             gs.Server = txtServer.Text
             gs.PortNumber = CType(txtPORT.Text, Int32)
             gs.Username = txtUsername.Text
-            gs.Password = txtPassword.Text
+            gs.Password = Convert.ToBase64String(ProtectedData.Protect(Encoding.UTF8.GetBytes(txtPassword.Text), Nothing, DataProtectionScope.CurrentUser))
             maps.Add(gs)
 
             Dim savePath As String = IO.Path.Combine(IO.Directory.GetParent(System.Windows.Forms.Application.ExecutablePath).ToString, "mappings.dat")
@@ -346,7 +348,7 @@ Public Class frmGClient
                     txtServer.Text = gs.Server
                     txtPORT.Text = CType(gs.PortNumber, String)
                     txtUsername.Text = gs.Username
-                    txtPassword.Text = gs.Password
+                    txtPassword.Text = Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(gs.Password), Nothing, DataProtectionScope.CurrentUser))
                 End If
             Next
             formatter = Nothing

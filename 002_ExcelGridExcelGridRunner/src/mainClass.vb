@@ -37,8 +37,8 @@ Friend Class mainClass
 
     Public Shared Function RunningInstance() As Process
         Dim current As Process = Process.GetCurrentProcess()
-        ' The match is by process name only, without the extension, and this process is skipped by
-        ' its Id.
+        ' The match is by process name, without the extension, and then by the file each runs from;
+        ' this process is skipped by its Id.
         Dim processes() As Process = Process.GetProcessesByName(current.ProcessName)
 
         'Loop through the running processes in with the same name
@@ -47,7 +47,7 @@ Friend Class mainClass
             'Ignore the current process
             If otherProc.Id <> current.Id Then
                 Dim pname As String = Assembly.GetExecutingAssembly().Location.Replace("/", "\")
-                Dim cname As String = current.MainModule.FileName
+                Dim cname As String = otherProc.MainModule.FileName
 
                 'Make sure that the process is running from the exe file.
                 If pname = cname Then

@@ -120,12 +120,16 @@ Public Class RunnerTests
                           Ui.Find(Of RadioButton)(runner, "radColumn").Checked = True
                           Ui.Find(Of RadioButton)(runner, "radGridbus").Checked = True
                       End Sub)
-        Dim fields As New Dictionary(Of String, String) From {{"txtInputExec", "$C$1"}, {"txtInput", "$A$2:$B$3"}, {"txtOutput", "$C$2:$C$3"}, {"txtServer", "localhost"}, {"txtPORT", "9191"}, {"txtUsername", "me"}, {"txtPassword", "pw"}}
+        Dim fields As New Dictionary(Of String, String) From {{"txtInputExec", "$C$1"}, {"txtInput", "$A$2:$B$3"}, {"txtOutput", "$C$2:$C$3"}, {"txtServer", "localhost"}, {"txtPORT", "9191"}, {"txtUsername", "me"}, {"txtPassword", "my pw"}}
         For Each field In fields
             SetText(field.Key, field.Value)
         Next
         ui.Click(runner, "cmdCancel")
         ui.WaitFor(Function() runner.IsDisposed)
+        Assert.DoesNotContain(fields("txtPassword"), IO.File.ReadAllText(settings))
+        ' Excel comes up after the runner's first try to attach has failed; a later try finds it.
+        GetType(Excel.Application).GetField("Current", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+        Task.Delay(900).ContinueWith(Sub(t) app = New Excel.Application(book))
         runner = ui.Start(Function() New frmGClient())
         Assert.Empty(ui.Messages)
         For Each field In fields
