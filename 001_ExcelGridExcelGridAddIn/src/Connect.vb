@@ -90,6 +90,8 @@ Imports Office = Microsoft.Office.Core
         addInInstance = addInInst
 
         Me.xlApp = CType(applicationObject, Microsoft.Office.Interop.Excel.Application)
+        ' Connected after the host has started: the host fires no OnStartupComplete then.
+        If connectMode <> Extensibility.ext_ConnectMode.ext_cm_Startup Then OnStartupComplete(custom)
     End Sub
 
 
@@ -113,6 +115,7 @@ Imports Office = Microsoft.Office.Core
                 .StartInfo.WindowStyle = ProcessWindowStyle.Normal
                 .Start()
             End With
+            proc.Dispose()
 
         Catch e As Exception
             MsgBox(e.ToString)

@@ -78,6 +78,7 @@ End Namespace
 
 Namespace Extensibility
     Public Enum ext_ConnectMode
+        ext_cm_AfterStartup = 0
         ext_cm_Startup = 1
     End Enum
 

@@ -25,6 +25,9 @@ Public Class AddInTests
         Assert.Equal("Excel Grid...", button.Caption)
         Assert.Equal("1", button.Tag)
         Assert.True(button.Visible)
+        Dim late As New Excel.Application(Nothing)
+        Call New Connect().OnConnection(late, ext_ConnectMode.ext_cm_AfterStartup, Nothing, custom)
+        Assert.Equal("Excel Grid...", Buttons(late).Single().Caption)
     End Sub
 
     <Fact> Public Sub TheButtonStartsTheRunnerOnTheActiveWorkbook()
