@@ -32,7 +32,7 @@ namespace ExcelGrid.GridClient
 		public override void ExecJobs()
 		{
 			// The run happens on its own thread, so ExecJobs returns at once. Exceptions raised
-			// there never reach the caller of ExecJobs.
+			// there never reach the caller of ExecJobs; they are reported through JobError.
 			runJobs = new Thread(new ThreadStart(RunJobs));
 			runJobs.Start();
 			
@@ -105,9 +105,13 @@ namespace ExcelGrid.GridClient
 				}
 				this.ga.Start();
 			}
+			catch(ThreadAbortException)
+			{
+				//StopJobs ended the run, so do nothing.
+			}
 			catch(System.Exception e)
 			{
-				throw e;
+				this.OnJobError(e);
 			}
 		}
 		public override void StopJobs()

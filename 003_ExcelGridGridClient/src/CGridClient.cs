@@ -81,12 +81,12 @@ namespace ExcelGrid.GridClient
 		protected void OnAppComplete()
 		{
 			// AppComplete fires at most once per client, even if several paths reach the end of
-			// the run. The flag is set only when a handler is attached, and GridBusClient's poll
-			// loop ends on this flag.
-			if (AppComplete!=null && !appComplete)
+			// the run. The flag is set whether a handler is attached or not, since GridBusClient's
+			// poll loop ends on this flag.
+			if (!appComplete)
 			{
 				// Reports the number of done jobs and the number of failed jobs.
-				Raise(delegate { AppComplete(doneJobs.Count, failedJobs.Count); });
+				if (AppComplete!=null) Raise(delegate { AppComplete(doneJobs.Count, failedJobs.Count); });
 				appComplete = true;
 			}
 		}

@@ -161,9 +161,10 @@ namespace ExcelGrid.GridClient
 						//get jobs
 						feedback = execRemoteCommand("getjobs", output, reader);
 						this.AppStatusEvent(feedback, AppStatusType.JobList);
-						// The job list is space-separated. Unknown names are added to jobs, which
-						// raises the total that the completion check compares against.
-						jobsink = feedback.Split(' ');
+						// The job list is space-separated, and empty words are skipped. Unknown names
+						// are added to jobs, which raises the total that the completion check
+						// compares against.
+						jobsink = feedback.Split(new char[]{' '}, StringSplitOptions.RemoveEmptyEntries);
 						foreach (string j in jobsink)
 						{
 							
@@ -227,7 +228,7 @@ namespace ExcelGrid.GridClient
 						jobsink = null;
 						feedback = execRemoteCommand("getservers", output, reader);
 						this.AppStatusEvent(feedback, AppStatusType.ServerList);
-						jobsink = feedback.Split(' ');
+						jobsink = feedback.Split(new char[]{' '}, StringSplitOptions.RemoveEmptyEntries);
 						foreach (string s in jobsink)
 						{
 							

@@ -82,7 +82,7 @@ namespace ExcelGrid.GridClient
 					case "host":
 						this.HostName=v;
 						break;
-					case "user":
+					case "os":
 						this.OS=v;
 						break;
 					default:

@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Net;
+using System.Net.Sockets;
 using System.Threading;
 using ExcelGrid.GridClient;
 using Xunit;
@@ -49,6 +51,50 @@ public class GridClientTests
 		Assert.Equal("11", results["2"]);
 		Assert.Equal(new[] { "1" }, failed);
 		Assert.Equal(new[] { 2, 1 }, counts);
+		// A run that can't be set up, here for want of jobs, is reported as an error.
+		AlchemiClient noJobs = new AlchemiClient();
+		noJobs.InExecutable = client.InExecutable;
+		Exception error = null;
+		noJobs.JobError += e => { error = e; finished.Set(); };
+		finished.Reset();
+		noJobs.ExecJobs();
+		Assert.True(finished.WaitOne(60000));
+		Assert.IsType<NullReferenceException>(error);
+	}
+
+	[Fact]
+	public void GridBusClientEndsTheRunWhenEveryListedJobIsDone()
+	{
+		TcpListener broker = new TcpListener(IPAddress.Loopback, 0);
+		broker.Start();
+		int port = ((IPEndPoint)broker.LocalEndpoint).Port;
+		GridBusClient client = new GridBusClient("localhost", port, SumJobs(new[] { "1", "2" }));
+		int[] counts = null;
+		client.AppComplete += (done, fail) => counts = new[] { done, fail };
+		client.ExecJobs();
+		using (TcpClient jobs = broker.AcceptTcpClient())
+		{
+			Assert.Equal("1,2,out.txt,;", new StreamReader(jobs.GetStream()).ReadLine());
+			StreamWriter w = new StreamWriter(jobs.GetStream());
+			w.WriteLine(port);
+			w.Flush();
+		}
+		// The monitor's job list ends with a space.
+		Dictionary<string, string> replies = new Dictionary<string, string> { { "getjobs", "j1 " }, { "getjobinfo j1", "job j1 status done" }, { "getjoboutput j1", "3" }, { "getservers", "n1" } };
+		using (TcpClient monitor = broker.AcceptTcpClient())
+		{
+			StreamReader r = new StreamReader(monitor.GetStream());
+			StreamWriter w = new StreamWriter(monitor.GetStream());
+			DateTime end = DateTime.Now.AddSeconds(40);
+			string line;
+			while (DateTime.Now < end && (line = r.ReadLine()) != null)
+			{
+				string reply;
+				w.WriteLine(replies.TryGetValue(line, out reply) ? reply : "OK");
+				w.Flush();
+			}
+		}
+		Assert.Equal(new[] { 1, 0 }, counts);
 	}
 
 	[Fact]
@@ -70,7 +116,8 @@ public class GridClientTests
 	public void ServerExtractInfoKeepsTheStatusOnAnUnknownWord()
 	{
 		Server server = new Server("x");
-		server.extractInfo("node n1 status busy host h1");
+		server.extractInfo("node n1 status busy host h1 user me os linux");
+		Assert.Equal("linux", server.OS);
 		Assert.Equal("n1", server.Name);
 		Assert.Equal(Server.ServerStatusType.Busy, server.Status);
 		Assert.Equal("h1", server.HostName);
