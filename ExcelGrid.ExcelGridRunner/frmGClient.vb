@@ -398,7 +398,6 @@ Public Class frmGClient
     Private Function PrepareJobs() As JobCollection
         Dim jobs As New JobCollection
         Dim inExe As String
-        Dim sbScrap As New StringBuilder
         Try
             inExe = CStr(xlSheet.Range(txtInputExec.Text).Value)
             For Each li As ListViewItem In lv.Items
@@ -418,65 +417,60 @@ Public Class frmGClient
 
             Dim rng As Microsoft.Office.Interop.Excel.Range = xlSheet.Range(txtInput.Text)
             Dim inputs(,) As Object = rng.Value
-            'Declare variable to hold rows and columns sizes
-            Dim made As Integer
-            Dim cpm As Integer
+            'Declare variable to hold the number of rows
+            Dim rows As Integer
             If radRow.Checked Then
-                made = rng.Rows.Count
-                cpm = rng.Columns.Count
+                rows = rng.Rows.Count
             ElseIf radColumn.Checked Then
-                made = rng.Columns.Count
-                cpm = rng.Rows.Count 'for convenience variables swapped
+                rows = rng.Columns.Count 'for convenience, columns are counted as rows
             End If
             'For each row in the excel range, create a job
-            For i As Integer = 1 To made
-                Dim opfs() As String = Nothing
+            For i As Integer = 1 To rows
                 Dim n As Integer 'index variable
 
-                ReDim opfs(cpm)
                 Dim j As Job = New Job("j" & i)
-                Dim j0 As GParameterCollection = New GParameterCollection
+                Dim parameters As GParameterCollection = New GParameterCollection
 
                 'get number of columns, if radRow is checked, this is for each row!
                 If radRow.Checked Then
                     For n = inputs.GetLowerBound(1) To inputs.GetUpperBound(1)
-                        Dim ip1 As GParameter = New GParameter
-                        ip1.ParamName = "P" & n
-                        ip1.ParameterDirection = GParamDirection.Input
+                        Dim inParam As GParameter = New GParameter
+                        inParam.ParamName = "P" & n
+                        inParam.ParameterDirection = GParamDirection.Input
                         If radFile.Checked Then
-                            ip1.ParameterType = GParamType.File
+                            inParam.ParameterType = GParamType.File
                         Else
-                            ip1.ParameterType = GParamType.ValueParameter
+                            inParam.ParameterType = GParamType.ValueParameter
                         End If
-                        ip1.Value = CStr(inputs(i, n))
-                        j0.Add(ip1)
+                        inParam.Value = CStr(inputs(i, n))
+                        parameters.Add(inParam)
                     Next
                 ElseIf radColumn.Checked Then
                     For n = inputs.GetLowerBound(0) To inputs.GetUpperBound(0)
-                        Dim ip2 As GParameter = New GParameter
-                        ip2.ParamName = "P" & n
-                        ip2.ParameterDirection = GParamDirection.Input
+                        Dim inParam As GParameter = New GParameter
+                        inParam.ParamName = "P" & n
+                        inParam.ParameterDirection = GParamDirection.Input
                         If radFile.Checked Then
-                            ip2.ParameterType = GParamType.File
+                            inParam.ParameterType = GParamType.File
                         Else
-                            ip2.ParameterType = GParamType.ValueParameter
+                            inParam.ParameterType = GParamType.ValueParameter
                         End If
-                        ip2.Value = CStr(inputs(n, i))
-                        j0.Add(ip2)
+                        inParam.Value = CStr(inputs(n, i))
+                        parameters.Add(inParam)
                     Next
                 End If
 
                 'add output mapping params if available..
                 If radAlchemi.Checked Then
                     For Each li As ListViewItem In lvOP.Items
-                        Dim par2 As GParameter = New GParameter
-                        par2.ParameterDirection = GParamDirection.Output
-                        par2.ParameterType = GParamType.File
-                        par2.Value = li.Text.ToString
-                        j0.Add(par2)
+                        Dim outParam As GParameter = New GParameter
+                        outParam.ParameterDirection = GParamDirection.Output
+                        outParam.ParameterType = GParamType.File
+                        outParam.Value = li.Text
+                        parameters.Add(outParam)
                     Next
                 End If
-                j.Parameters = j0
+                j.Parameters = parameters
                 jobs.Add(j)
             Next
             Return jobs
@@ -511,22 +505,20 @@ Public Class frmGClient
     Private Sub Grid_ThreadFailed(ByVal id As String, ByVal e As System.Exception) Handles cgc.JobFailed
         Try
             Dim rng As Microsoft.Office.Interop.Excel.Range = xlSheet.Range(txtOutput.Text)
-            Dim made As Integer
-            Dim opt As String
+            Dim rows As Integer
             If radRow.Checked Then
-                made = rng.Rows.Count
+                rows = rng.Rows.Count
                 rng = rng.Rows(CDbl(id + 1))
             ElseIf radColumn.Checked Then
-                made = rng.Columns.Count
+                rows = rng.Columns.Count
                 rng = rng.Columns(CDbl(id + 1))
             End If
 
             rng.Value = "ERROR"
-            frmProg.lblProgress.Text = "Job " & curJob & " Of " & made & " completed..."
+            frmProg.lblProgress.Text = "Job " & curJob & " Of " & rows & " completed..."
             frmProg.pbar.PerformStep()
             showStatus("Job " & id & " failed.")
-            opt &= vbCrLf & "Total time taken so far = " & DateDiff(DateInterval.Second, appStart, Now) & " seconds."
-            showStatus(opt)
+            showStatus(vbCrLf & "Total time taken so far = " & DateDiff(DateInterval.Second, appStart, Now) & " seconds.")
             curJob += 1
             If e IsNot Nothing Then showStatus("Error:" & e.ToString() & vbCrLf)
         Catch ex As Exception
@@ -538,19 +530,19 @@ Public Class frmGClient
     Private Sub Grid_ThreadComplete(ByVal id As String, ByVal result() As Object) Handles cgc.JobComplete
         Try
             Dim rng As Microsoft.Office.Interop.Excel.Range = xlSheet.Range(txtOutput.Text)
-            Dim made As Integer
+            Dim rows As Integer
             If radRow.Checked Then
-                made = rng.Rows.Count
+                rows = rng.Rows.Count
                 rng = rng.Rows(CDbl(id + 1))
             ElseIf radColumn.Checked Then
-                made = rng.Columns.Count
+                rows = rng.Columns.Count
                 rng = rng.Columns(CDbl(id + 1))
             End If
             'write to excel file.
             rng.Value = result(0)
-            frmProg.lblProgress.Text = "Job " & curJob & " Of " & made & " completed..."
+            frmProg.lblProgress.Text = "Job " & curJob & " Of " & rows & " completed..."
             frmProg.pbar.PerformStep()
-            showStatus("Job " & curJob & " Of " & made & " completed...")
+            showStatus("Job " & curJob & " Of " & rows & " completed...")
             showStatus("Total time taken so far = " & DateDiff(DateInterval.Second, appStart, Now) & " seconds." & vbCrLf)
             curJob += 1
         Catch ex As Exception

@@ -29,10 +29,7 @@ Friend Class mainClass
             Exit Sub
         End If
 
-        Dim tmp As New frmGClient()
-        If tmp IsNot Nothing Then
-            Application.Run(tmp)
-        End If
+        Application.Run(New frmGClient())
     End Sub
 
     Public Shared Function RunningInstance() As Process
