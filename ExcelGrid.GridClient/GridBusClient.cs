@@ -128,7 +128,7 @@ namespace ExcelGrid.GridClient
 			StreamReader reader = null; 
 			StreamWriter output = null;
 			string feedback=null;
-			string[] jobsink=null;
+			string[] names=null;
 			try
 			{
 				
@@ -164,8 +164,8 @@ namespace ExcelGrid.GridClient
 						// The job list is space-separated, and empty words are skipped. Unknown names
 						// are added to jobs, which raises the total that the completion check
 						// compares against.
-						jobsink = feedback.Split(new char[]{' '}, StringSplitOptions.RemoveEmptyEntries);
-						foreach (string j in jobsink)
+						names = feedback.Split(new char[]{' '}, StringSplitOptions.RemoveEmptyEntries);
+						foreach (string j in names)
 						{
 							
 							//check if job exists
@@ -225,11 +225,11 @@ namespace ExcelGrid.GridClient
 							this.OnAppComplete();
 						}
 						//Servers 
-						jobsink = null;
+						names = null;
 						feedback = execRemoteCommand("getservers", output, reader);
 						this.AppStatusEvent(feedback, AppStatusType.ServerList);
-						jobsink = feedback.Split(new char[]{' '}, StringSplitOptions.RemoveEmptyEntries);
-						foreach (string s in jobsink)
+						names = feedback.Split(new char[]{' '}, StringSplitOptions.RemoveEmptyEntries);
+						foreach (string s in names)
 						{
 							
 							//check if server exists
@@ -275,7 +275,7 @@ namespace ExcelGrid.GridClient
 										}
 										break;
 								}
-								jobsink=null;
+								names=null;
 							}
 						
 						}
@@ -386,7 +386,7 @@ namespace ExcelGrid.GridClient
 			StreamReader sr = new StreamReader(tc.GetStream());
 			// Reader and writer share one network stream.
 			StreamWriter sw = new StreamWriter(tc.GetStream()); 
-			return (object[])(new object[]{tc, sr, sw});
+			return new object[]{tc, sr, sw};
 		}
 		private void disconnect(TcpClient tc)
 		{
@@ -423,11 +423,8 @@ namespace ExcelGrid.GridClient
 		
 		private string execRemoteCommand(string command, StreamWriter w, StreamReader r)
 		{
-			string res="";
 			send(command, w);
-			res = receive(r);
-			
-			return res;
+			return receive(r);
 		}
 
 		private void resetConn()

@@ -44,10 +44,9 @@ namespace ExcelGrid.GridClient
 				Done – Job is finished.
 				Failed – Job has attempted, but failed to start.
 				*/
-				string res = reply;
 				string[] keys;
 				string k,v;
-				keys = res.Split(' ');
+				keys = reply.Split(' ');
 				for (i=0;i<keys.Length;i=i+2)
 				{
 					k = keys[i];

@@ -50,10 +50,9 @@ namespace ExcelGrid.GridClient
 			 * Relevant info extracted from a reply of key/value pairs:
 			node, status, host, load, user, os
 			*/
-			string res = reply;
 			string[] keys;
 			string k,v;
-			keys = res.Split(' ');
+			keys = reply.Split(' ');
 			for (i=0;i<keys.Length;i=i+2)
 			{
 				k = keys[i];
